@@ -364,7 +364,7 @@ Public Class Utilities
 
     ''' <summary>
     ''' Like CreateDirectory2, but also accepts a file path, whose file name TruncateFileName cuts
-    ''' first. Success sets ErrorStatus to 1, not 0.
+    ''' first. Success sets ErrorStatus to 0.
     ''' </summary>
     Public Function CreateDirectory3(strPath As String, ByRef ErrorStatus As Short, ByRef ErrorMessage As String) As Boolean
         Try
@@ -397,7 +397,7 @@ Public Class Utilities
                     End If
                 End If
             Next
-            ErrorStatus = 1
+            ErrorStatus = 0
             ErrorMessage = ""
             CreateDirectory3 = blnSuccess
 
@@ -429,7 +429,7 @@ Public Class Utilities
         Colon
     End Enum
     ''' <summary>
-    ''' Colon, like any value other than Dash and Underscore, gives the dot.
+    ''' Dash gives "-", Underscore "_", Colon ":", and any other value the dot.
     ''' </summary>
     Public Function DateNow(Optional ByRef Delimiter As EnumDelimiters = EnumDelimiters.Dot) As String
         '   Purpose: Returns the DateNow in the format, yyyy.mm.dd.
@@ -441,6 +441,8 @@ Public Class Utilities
             strDelimiter = "-"
         ElseIf Delimiter = EnumDelimiters.Underscore Then
             strDelimiter = "_"
+        ElseIf Delimiter = EnumDelimiters.Colon Then
+            strDelimiter = ":"
         Else
             strDelimiter = "."
         End If
@@ -544,9 +546,9 @@ Public Class Utilities
         '$ *=====================================================================
 
         '$ Set path of temp file to be debugged here.
-        strPath = System.Environment.GetEnvironmentVariable("TMP").Trim()
+        strPath = Trim(System.Environment.GetEnvironmentVariable("TMP"))
         If strPath = "" Then
-            strPath = System.Environment.GetEnvironmentVariable("TEMP").Trim
+            strPath = Trim(System.Environment.GetEnvironmentVariable("TEMP"))
         End If
         If strPath = "" Then
             strPath = My.Application.Info.DirectoryPath
@@ -1814,7 +1816,6 @@ Public Class Utilities
             Else
 
                 TextContainsKeyWords = False
-                Exit Function
 
             End If
 
@@ -2046,6 +2047,7 @@ Public Class Utilities
     ''' </summary>
     Public Function ValidateAgainstSchema(ByRef xmlDOM As XmlDocument, strSchemaLocation As String, strNamespace As String, ByRef errSrc As String, Optional ByRef RaiseError As Boolean = Nothing) As XmlException
 
+        mvarValidateException = Nothing
         xmlDOM.Schemas.Add(strNamespace, strSchemaLocation)
         xmlDOM.Validate(AddressOf Me.ValidationCallBack)
 
