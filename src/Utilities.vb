@@ -915,7 +915,8 @@ Public Class Utilities
 
     ''' <summary>
     ''' Returns the command path from the Visual Studio "Open" verb under HKEY_CLASSES_ROOT. The
-    ''' flags pick the key, and a later flag wins over an earlier one.
+    ''' flags pick the key, and a later flag wins over an earlier one. With no flag, it returns the
+    ''' path that Windows registers for ExeName under App Paths, or "" where none is registered.
     ''' </summary>
     Public Function GetApplicationPath(ByVal ExeName As String, Optional ByRef NetVersion2003 As Boolean = False, Optional ByRef NetVersion2005 As Boolean = False, Optional ByRef NetVersion2008 As Boolean = False, Optional ByRef NetVersion2010 As Boolean = False, Optional ByRef CSharpNet As Boolean = False) As String
 
@@ -948,10 +949,16 @@ Public Class Utilities
                             regkey = Registry.ClassesRoot.OpenSubKey("VisualStudio.vb.14.0\shell\Open\Command", False)      'For 2015
                         End If
                     End If
+                    If Not (NetVersion2005 Or NetVersion2008 Or NetVersion2010) Then
+                        regkey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & ExeName, False)
+                        If regkey Is Nothing Then Return ""
+                        strPath = Replace(regkey.GetValue("", ""), """", "")
+                        If InStr(1, strPath, "/") > 0 Then strPath = Left(strPath, InStr(1, strPath, "/") - 1)
+                        Return strPath
+                    End If
                 End If
 
-                ' With NetVersion2003 and every other flag False, no key is opened and this
-                ' throws.
+                ' A flag whose key is missing throws.
                 If regkey Is Nothing Then
                     Throw New System.Exception("XCG: Cannot find registry value for Visual Studio.")
                 End If

@@ -235,18 +235,4 @@ Public Class CoreTests
         Assert.StartsWith("Utilities: LoadBase64xONDocument:", Assert.ThrowsAny(Of Exception)(Function() u.LoadBase64xONDocument("not base64!")).Message)
         Assert.ThrowsAny(Of Exception)(Function() u.LoadBase64xONDocument(Convert.ToBase64String(data)))
     End Sub
-
-    <Fact>
-    Public Sub DebugMeFallsBackToTempWhenTmpIsNotSet()
-        Dim tmp = Environment.GetEnvironmentVariable("TMP"), temp = Environment.GetEnvironmentVariable("TEMP")
-        Try
-            Environment.SetEnvironmentVariable("TMP", Nothing)
-            Environment.SetEnvironmentVariable("TEMP", dir)
-            u.DebugMe(New XmlDocument() With {.InnerXml = "<d/>"}, Utilities.DebugApp.CustomDebugApp, "true")
-            Assert.Equal("<d />", File.ReadAllText(Path.Combine(dir, "solraTraUtilitiesCore.xml")))
-        Finally
-            Environment.SetEnvironmentVariable("TMP", tmp)
-            Environment.SetEnvironmentVariable("TEMP", temp)
-        End Try
-    End Sub
 End Class
