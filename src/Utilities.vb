@@ -655,7 +655,7 @@ Public Class Utilities
                 End If
 
                 '$ Set the full path of the temp xml file to be launched.
-                strTempPath = strTempPath & "\" & GetFileName(AppDomain.CurrentDomain.BaseDirectory) & ".xml"
+                strTempPath = strTempPath & "\" & My.Application.Info.AssemblyName & ".xml"
 
                 '$ Save the current dom object passed to routine as temporary xml document.
                 xmlDom.Save(strTempPath)

@@ -82,6 +82,10 @@ Public Class ViewerTests
     Public Sub DebugMeWithMoreArgumentsOpensTheGivenOrLoadedFileOrTheOpenWithDialog()
         u.DebugMe(doc, Utilities.DebugApp.Notepad, "", True, dir & "/given.xml", True)
         Assert.Equal("notepad.exe: " & dir & "/given.xml", Opened())
+        Dim tempFolder = My.Computer.FileSystem.SpecialDirectories.Temp
+        u.DebugMe(doc, Utilities.DebugApp.Notepad, "", True)
+        Assert.Equal("<d />", File.ReadAllText(Path.Combine(tempFolder, "solraTraUtilitiesCore.xml")))
+        Assert.Equal("notepad.exe: " & tempFolder & "solraTraUtilitiesCore.xml", Opened())
 
         File.WriteAllText(Path.Combine(dir, "loaded.xml"), "<d/>")
         Dim loaded As New XmlDocument()
