@@ -221,8 +221,8 @@ Public Class Utilities
 
     ''' <summary>
     ''' Parses "M/D/Y H:M:S [AM|PM]". A missing date or time part fails an index and returns False.
-    ''' A two-digit year gets "20" in front, and hour 4 with PM becomes "16". The suffix is
-    ''' year_month_day_hour_minute_second.
+    ''' A two-digit year gets "20" in front, hour 4 with PM becomes "16", 12 with PM stays "12" and
+    ''' 12 with AM becomes "00". The suffix is year_month_day_hour_minute_second.
     ''' </summary>
     Public Function ConvertDateTime(ByRef strRawDateTime As String, ByRef strYear As String, ByRef strMonth As String, ByRef strDay As String, ByRef strHour As String, ByRef strMinute As String, ByRef strSecond As String, ByRef strFileNameSuffix As String) As Boolean
 
@@ -277,7 +277,9 @@ Public Class Utilities
             End If
 
             If UCase(strDayOrNight) = "PM" Then
-                strHour = Pad0(CShort(strTime(0)) + 12, 2)
+                strHour = Pad0(CShort(strTime(0)) Mod 12 + 12, 2)
+            ElseIf UCase(strDayOrNight) = "AM" Then
+                strHour = Pad0(CShort(strTime(0)) Mod 12, 2)
             Else
                 strHour = Pad0(strTime(0), 2)
 

@@ -154,6 +154,10 @@ Public Class CoreTests
         Assert.Equal({"2021", "04", "05", "16", "07", "09"}, {year, month, day, hour, minute, second})
         Assert.True(u.ConvertDateTime("12/31/2020 23:59:01", year, month, day, hour, minute, second, suffix))
         Assert.Equal("2020_12_31_23_59_01", suffix)
+        Assert.True(u.ConvertDateTime("1/2/2021 12:30:15 PM", year, month, day, hour, minute, second, suffix))
+        Assert.Equal("12", hour)
+        Assert.True(u.ConvertDateTime("1/2/2021 12:30:15 AM", year, month, day, hour, minute, second, suffix))
+        Assert.Equal("2021_01_02_00_30_15", suffix)
         Assert.False(u.ConvertDateTime("12/31/2020", year, month, day, hour, minute, second, suffix))
     End Sub
 
