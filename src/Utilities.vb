@@ -1099,11 +1099,11 @@ Public Class Utilities
 
     ''' <summary>
     ''' Reads a value through the Win32 ANSI registry API. hKey is a root or open key handle.
-    ''' DefaultValue is returned when the key cannot be opened.
+    ''' DefaultValue is returned when the key cannot be opened or the value cannot be read.
     ''' </summary>
     Public Function GetRegistryValue(ByVal hKey As Integer, ByVal KeyName As String, ByVal ValueName As String, Optional ByRef DefaultValue As Object = Nothing)
         '   Outputs   : Returns the value of a registry value under the given key.
-        Dim lphKey As Integer, lpcbData As Integer, lpType As Integer, DataItm As Integer
+        Dim lphKey As Integer, lpcbData As Integer, lpType As Integer, DataItm As Integer, lResult As Integer
         Dim bDataBuffer() As Byte, lDataBufferSize As Integer
         Dim sDataItm As String
         GetRegistryValue = IIf(DefaultValue Is Nothing, Nothing, DefaultValue)
@@ -1112,9 +1112,14 @@ Public Class Utilities
             ' lDataBufferSize set to the size needed, and is then read a second time.
             lDataBufferSize = 1024
             ReDim bDataBuffer(lDataBufferSize - 1)
-            If RegQueryValueEx(lphKey, ValueName, 0, lpType, bDataBuffer(0), lDataBufferSize) = ERROR_MORE_DATA Then
+            lResult = RegQueryValueEx(lphKey, ValueName, 0, lpType, bDataBuffer(0), lDataBufferSize)
+            If lResult = ERROR_MORE_DATA Then
                 ReDim bDataBuffer(lDataBufferSize - 1)
-                RegQueryValueEx(lphKey, ValueName, 0, lpType, bDataBuffer(0), lDataBufferSize)
+                lResult = RegQueryValueEx(lphKey, ValueName, 0, lpType, bDataBuffer(0), lDataBufferSize)
+            End If
+            If lResult <> 0 Then
+                RegCloseKey(lphKey)
+                Return GetRegistryValue
             End If
             Select Case lpType
                 Case REG_EXPAND_SZ, REG_SZ

@@ -31,9 +31,10 @@ Public Class RegistryTests
     End Sub
 
     <Fact>
-    Public Sub GetRegistryValueGivesTheDefaultForAMissingKeyAndRefusesOtherTypes()
+    Public Sub GetRegistryValueGivesTheDefaultForAMissingKeyOrValueAndRefusesOtherTypes()
         Assert.Equal("none", u.GetRegistryValue(HKEY_LOCAL_MACHINE, "Software\Missing", "Name", "none"))
         Write(Registry.LocalMachine, "Software\Test", "Big", 5L, RegistryValueKind.QWord)
+        Assert.Equal("none", u.GetRegistryValue(HKEY_LOCAL_MACHINE, "Software\Test", "Name", "none"))
         Assert.Equal("Unsupported value type", Assert.ThrowsAny(Of Exception)(Function() u.GetRegistryValue(HKEY_LOCAL_MACHINE, "Software\Test", "Big")).Message)
     End Sub
 
