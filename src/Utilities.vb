@@ -955,6 +955,7 @@ Public Class Utilities
                         regkey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & ExeName, False)
                         If regkey Is Nothing Then Return ""
                         strPath = Replace(regkey.GetValue("", ""), """", "")
+                        regkey.Close()
                         If InStr(1, strPath, "/") > 0 Then strPath = Left(strPath, InStr(1, strPath, "/") - 1)
                         Return strPath
                     End If
@@ -966,6 +967,7 @@ Public Class Utilities
                 End If
 
                 strPath = regkey.GetValue("")
+                regkey.Close()
 
                 If strPath <> "" Then
                     ' Keeps the text before the first "/" and strips the quotes. A quoted path
@@ -982,6 +984,7 @@ Public Class Utilities
                 End If
 
                 strPath = regkey.GetValue("")
+                regkey.Close()
 
                 If strPath <> "" Then
                     strPath = Left(strPath, InStr(1, strPath, "/") - 1)
@@ -1200,6 +1203,7 @@ Public Class Utilities
 
         If Not RegKey Is Nothing Then
             StringBuff = RegKey.GetValue("")
+            RegKey.Close()
 
             If Trim(StringBuff) <> "" Then
                 ' Cuts two characters before the first "%", which drops the space and quote in
