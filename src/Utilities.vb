@@ -907,7 +907,7 @@ Public Class Utilities
     ''' </summary>
     Public Function EndsWith(ByRef lookIn As String, ByRef lookFor As String) As Boolean
 
-        If InStrRev(lookIn, lookFor) = Len(lookIn) - Len(lookFor) + 1 Then
+        If Len(lookFor) <= Len(lookIn) And InStrRev(lookIn, lookFor) = Len(lookIn) - Len(lookFor) + 1 Then
             Return True
         Else
             Return False

@@ -180,6 +180,7 @@ Public Class CoreTests
         Assert.Equal("ab_c:", u.RemoveSpecialCharacters("a?b;.-'()[]!/~`&%$#+=,<>_c:" & Chr(34)))
         Assert.True(u.EndsWith("abc.xml", ".xml"))
         Assert.False(u.EndsWith("a.xml.bak", ".xml"))
+        Assert.False(u.EndsWith("xml", ".xml"))
         Assert.True(u.TextContainsKeyWord("abc", "bc"))
         Assert.False(u.TextContainsKeyWord("abc", "x"))
         Assert.True(u.TextContainsKeyWords("abc", {"x", "b"}))
