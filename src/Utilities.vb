@@ -1403,7 +1403,7 @@ Public Class Utilities
     Public Sub LaunchWindowsExplorer(ByVal strPath As String)
         '   Purpose: Opens the output file in Windows Explorer
 
-        Dim ProcessID As Short
+        Dim ProcessID As Integer
 
         ' strPath is added to the command line unquoted, so a path with spaces must arrive already
         ' quoted.
@@ -1785,6 +1785,7 @@ Public Class Utilities
                 p.WaitForExit()
                 intReturnCode = p.ExitCode
             End If
+            p.Dispose()
 
 
         Catch ex As Exception
