@@ -418,7 +418,7 @@ Public Class Utilities
         Dim strTemp As String
 
         '   Create a string from the current date.
-        strTemp = Now.Year & "." & Pad0(CStr(Now.Month), 2) & "." & Pad0(CStr(Now.Day.ToString), 2)
+        strTemp = Now.Year & "." & Pad0(CStr(Now.Month), 2) & "." & Pad0(CStr(Now.Day), 2)
 
         '   Return the String.
         DateNow = strTemp
@@ -452,7 +452,7 @@ Public Class Utilities
 
 
         '   Create a string from the current date.
-        strTemp = Now.Year & strDelimiter & Pad0(CStr(Now.Month.ToString), 2) & strDelimiter & Pad0(CStr(Now.Day.ToString), 2)
+        strTemp = Now.Year & strDelimiter & Pad0(CStr(Now.Month), 2) & strDelimiter & Pad0(CStr(Now.Day), 2)
 
         '   Return the String.
         Return strTemp
@@ -922,7 +922,7 @@ Public Class Utilities
     ''' </summary>
     Public Function GetApplicationPath(ByVal ExeName As String, Optional ByRef NetVersion2003 As Boolean = False, Optional ByRef NetVersion2005 As Boolean = False, Optional ByRef NetVersion2008 As Boolean = False, Optional ByRef NetVersion2010 As Boolean = False, Optional ByRef CSharpNet As Boolean = False) As String
 
-        Dim strMethodName As String = System.Reflection.MethodBase.GetCurrentMethod().Name.ToString().Replace("()", "").ToString()
+        Dim strMethodName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
 
         Try
             Dim strPath As String = ""
@@ -1109,7 +1109,7 @@ Public Class Utilities
         Dim lphKey As Integer, lpcbData As Integer, lpType As Integer, DataItm As Integer, lResult As Integer
         Dim bDataBuffer() As Byte, lDataBufferSize As Integer
         Dim sDataItm As String
-        GetRegistryValue = IIf(DefaultValue Is Nothing, Nothing, DefaultValue)
+        GetRegistryValue = DefaultValue
         If RegOpenKeyEx(hKey, KeyName, 0, KEY_READ, lphKey) = 0 Then
             ' 1024 bytes covers most values. A larger value returns ERROR_MORE_DATA with
             ' lDataBufferSize set to the size needed, and is then read a second time.
@@ -1129,7 +1129,7 @@ Public Class Utilities
                     ' String data counts its terminating null, so one byte is dropped.
                     sDataItm = New String(Chr(0), lDataBufferSize - 1)
                     CopyMemory(sDataItm, bDataBuffer(0), lDataBufferSize - 1)
-                    GetRegistryValue = CStr(sDataItm)
+                    GetRegistryValue = sDataItm
                 Case REG_BINARY
                     If Not lDataBufferSize = bDataBuffer.Length + 1 Then
                         ReDim Preserve bDataBuffer(lDataBufferSize - 1)
@@ -1138,13 +1138,13 @@ Public Class Utilities
                 Case REG_DWORD
                     ' A DWORD is the first four bytes of the buffer.
                     CopyMemory(DataItm, bDataBuffer(0), 4)
-                    GetRegistryValue = CInt(DataItm)
+                    GetRegistryValue = DataItm
                 Case REG_MULTI_SZ
                     ' A multi-string ends in two nulls, so two bytes are dropped. The nulls
                     ' between the strings stay in the result.
                     sDataItm = New String(Chr(0), lDataBufferSize - 2)
                     CopyMemory(sDataItm, bDataBuffer(0), lDataBufferSize - 2)
-                    GetRegistryValue = CStr(sDataItm)
+                    GetRegistryValue = sDataItm
                 ' The key is closed before the throw because the RegCloseKey after End Select is
                 ' not reached from here.
                 Case Else
@@ -2038,7 +2038,7 @@ Public Class Utilities
         strPath = Replace(strPath, "/", "\", 1, -1, CompareMethod.Binary)
 
         '    Return the entire string if passed only a path.
-        If Right$(strPath, Len(strPath) - Len(strPath) + 1) = "\" Then
+        If Right$(strPath, 1) = "\" Then
             TruncateFileName = strPath
             Exit Function
         End If
@@ -2119,7 +2119,7 @@ Public Class Utilities
             ByteCount = ReadBuffer.Length
 
             ' The output is never longer than the input, so ByteCount + 1 bytes is enough room.
-            ReDim dReadBuffer(ByteCount + 1 - 1)
+            ReDim dReadBuffer(ByteCount)
 
             While i < ByteCount
                 ' After every 10 bytes kept, 3 input bytes are skipped: input 0-9 are kept, 10-12
