@@ -228,7 +228,6 @@ Public Class Utilities
 
         Try
 
-            Dim strReturn As String
             Dim strDummy() As String
             Dim strDate() As String
             Dim strTime() As String
@@ -331,7 +330,6 @@ Public Class Utilities
             Dim substr As String
             Dim index As Integer
             Dim blnSuccess As Boolean = False
-            Dim strErrMessage As String
 
             If Not (Path.EndsWith("\")) Then
                 Path = Path & "\"
@@ -376,7 +374,6 @@ Public Class Utilities
             Dim substr As String
             Dim index As Integer
             Dim blnSuccess As Boolean = False
-            Dim strErrMessage As String
 
             strPath = Replace(strPath, "/", "\")
 
@@ -720,9 +717,6 @@ Public Class Utilities
     ''' </summary>
     Public Function DeleteFile(ByRef strPath, ByRef blnShowWarning, ByRef ErrorStatus, ByRef ErrorMessage) As Boolean
 
-        Dim blnExists
-
-
         Try
 
             If File.Exists(strPath) Then
@@ -803,7 +797,6 @@ Public Class Utilities
 
         Dim strTemp As String
         Dim intTemp As Integer
-        Dim strARY() As String
         Dim strHours As String
         Dim intHours As Integer
         Dim strHoursBeginARY() As String
@@ -1106,7 +1099,7 @@ Public Class Utilities
     ''' </summary>
     Public Function GetRegistryValue(ByVal hKey As Integer, ByVal KeyName As String, ByVal ValueName As String, Optional ByRef DefaultValue As Object = Nothing)
         '   Outputs   : Returns the value of a registry value under the given key.
-        Dim lphKey As Integer, lpcbData As Integer, lpType As Integer, DataItm As Integer, lResult As Integer
+        Dim lphKey As Integer, lpType As Integer, DataItm As Integer, lResult As Integer
         Dim bDataBuffer() As Byte, lDataBufferSize As Integer
         Dim sDataItm As String
         GetRegistryValue = DefaultValue
@@ -1161,10 +1154,8 @@ Public Class Utilities
     ''' gives "../", and fewer than three backslashes give "".
     ''' </summary>
     Public Function GetRelativePath(ByRef schemaFilePath As String) As String
-        Dim position As Integer
         Dim substr As String
         Dim index As Integer
-        Dim tempStr As String
         Dim numCharsToMove As Integer
 
         numCharsToMove = CountCharactersInString(schemaFilePath, "\") - 2
@@ -1521,7 +1512,6 @@ Public Class Utilities
         Dim strFilePath As String
         Dim strFileName As String
         Dim strFilePathSpec As String
-        Dim blnExists As Boolean
 
         strFilePath = My.Application.Info.DirectoryPath & "\Temp"
         strFileName = "OpenXMLInExplorer.xml"
@@ -1541,7 +1531,6 @@ Public Class Utilities
         Dim strFilePath As String
         Dim strFileName As String
         Dim strFilePathSpec As String
-        Dim blnExists As Boolean
 
         strFilePath = My.Application.Info.DirectoryPath & "\Temp"
         strFileName = "OpenXMLInExplorer.xml"
@@ -1614,7 +1603,6 @@ Public Class Utilities
             Dim indx As Integer
             Dim chr As Char
             Dim strTemp As String
-            Dim strMessage As String
 
             str = Trim(str)
             strTemp = ""
@@ -2108,8 +2096,6 @@ Public Class Utilities
         '$ ======================================================================================================
 
         Dim ReadBuffer As Byte(), ByteCount As Integer, dReadBuffer As Byte(), i As Integer, j As Integer
-
-        Dim strReturn As String
 
         Dim xDoc As New System.Xml.XmlDocument
 
