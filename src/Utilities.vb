@@ -228,40 +228,40 @@ Public Class Utilities
 
         Try
 
-            Dim strDummy() As String
+            Dim strParts() As String
             Dim strDate() As String
             Dim strTime() As String
             Dim intX As Integer
-            Dim strDay2 As String = ""
+            Dim strRawDate As String = ""
             Dim strTimeOfDay As String = ""
             Dim strDayOrNight As String = ""
 
             ' Parts after the third are ignored. Without an AM or PM marker, the hour is used as
             ' given.
-            strDummy = strRawDateTime.Split(New [Char]() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
+            strParts = strRawDateTime.Split(New [Char]() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
 
-            For intX = 0 To strDummy.Length - 1
+            For intX = 0 To strParts.Length - 1
 
                 Select Case intX
 
                     Case 0
 
-                        strDay2 = strDummy(0)
+                        strRawDate = strParts(0)
 
                     Case 1
 
-                        strTimeOfDay = strDummy(1)
+                        strTimeOfDay = strParts(1)
                         strDayOrNight = "Military"
 
                     Case 2
 
-                        strDayOrNight = strDummy(2)
+                        strDayOrNight = strParts(2)
 
                 End Select
 
             Next intX
 
-            strDate = strDay2.Split(New [Char]() {"/"c}, System.StringSplitOptions.RemoveEmptyEntries)
+            strDate = strRawDate.Split(New [Char]() {"/"c}, System.StringSplitOptions.RemoveEmptyEntries)
             strTime = strTimeOfDay.Split(New [Char]() {":"c}, System.StringSplitOptions.RemoveEmptyEntries)
 
             '         Use the built in function Pad0.
